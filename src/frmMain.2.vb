@@ -96,7 +96,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub ChkConfBasica_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub ChkConfBasica_CheckedChanged(sender As Object, e As EventArgs) Handles chkConfBasica.CheckedChanged, chkConfPro.CheckedChanged, chkConfRitmos.CheckedChanged
         Try
             ' The text is rebuilt from empty so that unticking a box removes its text.
             Me.txtTramasConfiguracion.Text = ""
@@ -111,7 +111,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' The arguments are not used, so the load passes Nothing.
     ''' </summary>
-    Private Sub Actualizar_Puertos_Com(sender As Object, e As LinkLabelLinkClickedEventArgs)
+    Private Sub Actualizar_Puertos_Com(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkActualizarPuertos.LinkClicked
         Try
             'Mostrar los puertos disponibles
             Call RellenarComboComs(cmbPuertoB360)
@@ -124,7 +124,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub btnConectarCom360_Click(sender As Object, e As EventArgs)
+    Private Sub btnConectarCom360_Click(sender As Object, e As EventArgs) Handles btnConectarCom360.Click
         Try
 
             ' The button caption holds the connection state, so the caption text must stay in step
@@ -176,7 +176,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' SerialPort raises DataReceived on a secondary thread, not on the UI thread.
     ''' </summary>
-    Private Sub comPC_DataReceived(sender As Object, e As SerialDataReceivedEventArgs)
+    Private Sub comPC_DataReceived(sender As Object, e As SerialDataReceivedEventArgs) Handles comPC.DataReceived
         Try
             'Leer lo que haya en el buffer
             Dim CantBuffer As Integer = comPC.BytesToRead
@@ -249,6 +249,33 @@ Partial Public Class frmMain
         Catch ex As Exception
             MsgBox("Error:" & ex.Message)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Appends texto at the end of rtb in color and scrolls to it. It may be called from the serial
+    ''' port's thread: the call is then made on the window's thread.
+    ''' </summary>
+    Public Sub AppendTextoenColor(rtb As RichTextBox, texto As String, color As Color)
+        If rtb.InvokeRequired Then
+            rtb.Invoke(New Action(Of RichTextBox, String, Color)(AddressOf AppendTextoenColor), rtb, texto, color)
+            Return
+        End If
+
+        rtb.SelectionStart = rtb.TextLength
+        rtb.SelectionLength = 0
+        rtb.SelectionColor = color
+        rtb.AppendText(texto)
+        rtb.SelectionColor = rtb.ForeColor
+        rtb.ScrollToCaret()
+    End Sub
+
+    ''' <summary>
+    ''' Shows a reply line of the beacon in the test log, on a line of its own, without the LF that
+    ''' the split on CR leaves at its start. An empty piece shows nothing.
+    ''' </summary>
+    Private Sub AnalizarTestEnCurso(bytes As Byte(), respuesta As String)
+        If respuesta.StartsWith(vbLf) Then respuesta = respuesta.Substring(1)
+        If respuesta <> "" Then AppendTextoenColor(rtbTestEnCurso, vbCrLf & respuesta, rtbTestEnCurso.ForeColor)
     End Sub
 
 End Class
