@@ -163,7 +163,7 @@ Partial Public Class frmMain
                 btnTestOFF.Enabled = False
                 btnTestOn.Enabled = False
 
-                pboxEstadoComBalizas.BackgroundImage = My.Resources.check_verde
+                pboxEstadoComBalizas.BackgroundImage = My.Resources.check_rojo
 
             End If
 
@@ -171,6 +171,22 @@ Partial Public Class frmMain
         Catch ex As Exception
             'Ignorar excepciones por el momento
         End Try
+    End Sub
+
+    Private Sub btnTestOn_Click(sender As Object, e As EventArgs) Handles btnTestOn.Click
+        If Test_Activar_Test() Then
+            Call AppendTextoenColor(rtbTestEnCurso, vbCrLf & ">> MODO TEST ACTIVADO", COLOR_VERDE)
+        Else
+            Call AppendTextoenColor(rtbTestEnCurso, vbCrLf & ">> ERROR AL ACTIVAR EL MODO TEST", COLOR_ROJO)
+        End If
+    End Sub
+
+    Private Sub btnTestOFF_Click(sender As Object, e As EventArgs) Handles btnTestOFF.Click
+        If Test_DESActivar_Test() Then
+            Call AppendTextoenColor(rtbTestEnCurso, vbCrLf & ">> MODO TEST DESACTIVADO", COLOR_VERDE)
+        Else
+            Call AppendTextoenColor(rtbTestEnCurso, vbCrLf & ">> ERROR AL DESACTIVAR EL MODO TEST", COLOR_ROJO)
+        End If
     End Sub
 
     ''' <summary>
@@ -223,11 +239,12 @@ Partial Public Class frmMain
                 ' has arrived. A lone CR or LF does not trigger processing.
                 If mvarDatosRecibidosCOMstr.Contains(vbCrLf) Then
                     ' Splitting on CR only leaves the LF at the start of every piece after the
-                    ' first. The last piece is whatever follows the final CR. For example,
+                    ' first. The last piece is whatever follows the final CR, and it is not
+                    ' analysed here: it is either empty or an unfinished reply. For example,
                     ' "OK\r\nER" gives "OK" and "\nER".
                     Dim respuestas() As String = mvarDatosRecibidosCOMstr.Split(vbCr)
 
-                    For i As Integer = 0 To respuestas.Length - 1
+                    For i As Integer = 0 To respuestas.Length - 2
                         ' Every reply in this batch receives the bytes of the current read only,
                         ' not the bytes that made up that reply.
                         AnalizarTestEnCurso(TramaRecibidaBytes, respuestas(i))

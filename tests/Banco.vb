@@ -62,6 +62,18 @@ Public Class Banco
         Ventana.Invoke(accion)
     End Sub
 
+    ''' <summary>
+    ''' Runs accion on the window's thread and returns the frame that the stand-in received then.
+    ''' </summary>
+    Public Function TramaTras(accion As Action) As Byte()
+        Dim trama As Byte() = Nothing
+        While TramasBaliza.TryTake(trama)
+        End While
+        Ui(accion)
+        Assert.True(TramasBaliza.TryTake(trama, 2000))
+        Return trama
+    End Function
+
     Public Shared Sub Esperar(condicion As Func(Of Boolean), Optional ms As Integer = 5000)
         Dim fin As Date = Date.Now.AddMilliseconds(ms)
         Do Until condicion()

@@ -10,9 +10,6 @@ Public Class ModTestTests
     Public Sub New(banco As Banco)
         Me.banco = banco
         banco.Conectar(True)
-        Dim descartada As Byte() = Nothing
-        While banco.TramasBaliza.TryTake(descartada)
-        End While
     End Sub
 
     ''' <summary>
@@ -20,8 +17,8 @@ Public Class ModTestTests
     ''' stand-in received.
     ''' </summary>
     Private Function Enviar(llamada As Func(Of Boolean), ByRef trama As Byte()) As Boolean
-        Dim resultado As Boolean = banco.Ui(llamada)
-        Assert.True(banco.TramasBaliza.TryTake(trama, 2000))
+        Dim resultado As Boolean
+        trama = banco.TramaTras(Sub() resultado = llamada())
         Return resultado
     End Function
 
@@ -100,26 +97,30 @@ Public Class ModTestTests
 
     <Fact>
     Public Sub SinRespuestaDevuelveFalse()
+        Dim resultado As Boolean = True
         banco.PausarBaliza(True)
         Try
-            Assert.False(banco.Ui(Function() Test_Echo()))
+            'La baliza recibe la trama al reanudarse y contesta tarde
+            banco.TramaTras(Sub()
+                                resultado = Test_Echo()
+                                banco.PausarBaliza(False)
+                            End Sub)
         Finally
             banco.PausarBaliza(False)
         End Try
-        'La baliza responde a la trama pendiente al reanudarse
-        Assert.True(banco.TramasBaliza.TryTake(Nothing, 2000))
+        Assert.False(resultado)
         Threading.Thread.Sleep(200)
     End Sub
 
     <Fact>
     Public Sub ComprobarTensionesEnRango()
-        Dim tramas As New List(Of Byte())
-        banco.Ui(Sub()
-                     For Each i In {DAQ_TENSION_MICRO, DAQ_TENSION_GPS, DAQ_TENSION_BLUETOOTH, DAQ_TENSION_SENSORES}
-                         banco.Ventana.mvarTensionesDAQ(i) = 3.3
-                     Next
-                     Assert.True(Test_Comprobar_Tensiones())
-                 End Sub)
+        Dim tramas As New List(Of Byte()) From {
+            banco.TramaTras(Sub()
+                                For Each i In {DAQ_TENSION_MICRO, DAQ_TENSION_GPS, DAQ_TENSION_BLUETOOTH, DAQ_TENSION_SENSORES}
+                                    banco.Ventana.mvarTensionesDAQ(i) = 3.3
+                                Next
+                                Assert.True(Test_Comprobar_Tensiones())
+                            End Sub)}
         Dim trama As Byte() = Nothing
         While banco.TramasBaliza.TryTake(trama, 500)
             tramas.Add(trama)

@@ -108,4 +108,43 @@ Public Class VentanaTests
         banco.Ui(Sub() ventana.chkProcesarRespuestas.Checked = False)
     End Sub
 
+    <Fact>
+    Public Sub UnaRespuestaPartidaEntreDosLecturasSeAnalizaUnaVezEntera()
+        banco.Conectar(True)
+        banco.Ui(Sub()
+                     ventana.chkProcesarRespuestas.Checked = True
+                     ventana.mvarDatosRecibidosCOMstr = ""
+                     ventana.rtbTestEnCurso.Clear()
+                 End Sub)
+        banco.BytesDeBaliza(Text.Encoding.ASCII.GetBytes("OK" & vbCrLf & "ER"))
+        banco.EsperarLog("OK")
+        Threading.Thread.Sleep(300)
+        banco.BytesDeBaliza(Text.Encoding.ASCII.GetBytes("ROR" & vbCrLf))
+        Assert.Equal(vbCrLf & "OK" & vbCrLf & "ERROR", banco.EsperarLog("ERROR"))
+        banco.Ui(Sub() ventana.chkProcesarRespuestas.Checked = False)
+    End Sub
+
+    <Fact>
+    Public Sub DesconectarMuestraLaImagenRoja()
+        banco.Conectar(True)
+        banco.Conectar(False)
+        Assert.Equal(Color.FromArgb(220, 0, 0).ToArgb, banco.Ui(Function() CType(ventana.pboxEstadoComBalizas.BackgroundImage, Bitmap).GetPixel(0, 0).ToArgb))
+    End Sub
+
+    <Fact>
+    Public Sub TestOnActivaElModoTest()
+        banco.Conectar(True)
+        Dim trama As Byte() = banco.TramaTras(Sub() ventana.btnTestOn.PerformClick())
+        Assert.Equal(Color.Green, banco.ColorEnLog(">> MODO TEST ACTIVADO"))
+        Assert.Equal(New Byte() {TEST_GENERAL, 0, 0, GENERAL_TEST_ON}, trama.Skip(6).Take(4))
+    End Sub
+
+    <Fact>
+    Public Sub TestOffDesactivaElModoTest()
+        banco.Conectar(True)
+        Dim trama As Byte() = banco.TramaTras(Sub() ventana.btnTestOFF.PerformClick())
+        Assert.Equal(Color.Green, banco.ColorEnLog(">> MODO TEST DESACTIVADO"))
+        Assert.Equal(New Byte() {TEST_GENERAL, 0, 0, GENERAL_TEST_OFF}, trama.Skip(6).Take(4))
+    End Sub
+
 End Class
