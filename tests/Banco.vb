@@ -16,6 +16,9 @@ Public Class Banco
     Private ReadOnly baliza As Process
 
     Public Sub New()
+        'Enlaces que un socat terminado a la fuerza haya dejado
+        IO.File.Delete(PUERTO)
+        IO.File.Delete(OTRO_EXTREMO)
         socat = Process.Start("socat", $"pty,link={PUERTO},raw,echo=0 pty,link={OTRO_EXTREMO},raw,echo=0")
         Esperar(Function() IO.File.Exists(PUERTO) AndAlso IO.File.Exists(OTRO_EXTREMO))
 
@@ -36,6 +39,7 @@ Public Class Banco
         Next
         Environment.CurrentDirectory = Carpeta
         Test_MF20.My.MySettings.Default.SettingPuertoB360 = PUERTO
+        Test_MF20.My.MySettings.Default.NumSerie = 5
         Test_MF20.My.MySettings.Default.VersionHw = 2
         Test_MF20.My.MySettings.Default.SubversionHw = 3
 
@@ -141,7 +145,7 @@ Public Class Banco
     Public Sub Dispose() Implements IDisposable.Dispose
         Ventana.BeginInvoke(New Action(AddressOf Ventana.Close))
         baliza.Kill()
-        socat.Kill()
+        Process.Start("kill", socat.Id.ToString()).WaitForExit() 'SIGTERM: socat quita sus enlaces
     End Sub
 
 End Class

@@ -146,8 +146,9 @@ Public Class ModTestTests
     Public Sub LaRespuestaSeBuscaTrasLaCabeceraYSeEsperaEntera()
         'Una trama sin cabecera: la baliza no contesta, y la respuesta llega tras texto y en dos partes
         Dim respuesta As Byte() = {64, 77, 70, 50, 13, 3, 2, 0, 0, 1, 1, 9, 9}
+        banco.Ventana.mvarDatosRecibidosCOM = {0}
         Dim espera As IAsyncResult = banco.Ventana.BeginInvoke(New Func(Of Byte())(Function() EnviarTrama_EsperarRespuesta({1, 2, 3}, 3000)))
-        Threading.Thread.Sleep(300)
+        Banco.Esperar(Function() banco.Ventana.mvarDatosRecibidosCOM.Length = 0)
         banco.BytesDeBaliza(Text.Encoding.ASCII.GetBytes("GPS ON" & vbCrLf).Concat(respuesta.Take(6)).ToArray)
         Threading.Thread.Sleep(300)
         banco.BytesDeBaliza(respuesta.Skip(6).Concat({CByte(0)}).ToArray)
