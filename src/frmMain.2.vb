@@ -64,7 +64,7 @@ Partial Public Class frmMain
             btnGrabarBaliza.Text = "Escribir HW"
 
             'Escribir directamente los valores por defecto
-            nudSemanaFabricacion.Value = DateAndTime.DateDiff(DateInterval.WeekOfYear, New Date(Date.Now.Year, 1, 1), Date.Now)
+            nudSemanaFabricacion.Value = DateAndTime.DatePart(DateInterval.WeekOfYear, Date.Now)
             ' The year is stored as two digits, for example 2024 becomes 24.
             nudAnoFabricacion.Value = Date.Now.Year - 2000
             nudNumSerie.Value = My.Settings.NumSerie

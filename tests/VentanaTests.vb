@@ -25,7 +25,7 @@ Public Class VentanaTests
                          Assert.Contains(Banco.PUERTO, combo.Items.Cast(Of String))
                      Next
                      Assert.Equal(Banco.PUERTO, ventana.cmbPuertoB360.SelectedItem)
-                     Assert.Equal(DateDiff(DateInterval.WeekOfYear, New Date(Date.Now.Year, 1, 1), Date.Now), CLng(ventana.nudSemanaFabricacion.Value))
+                     Assert.Equal(DatePart(DateInterval.WeekOfYear, Date.Now), CInt(ventana.nudSemanaFabricacion.Value))
                      Assert.Equal(Date.Now.Year - 2000, ventana.nudAnoFabricacion.Value)
                      Assert.Equal(5D, ventana.nudNumSerie.Value)
                      Assert.Equal(2D, ventana.nudVersionHardware.Value)
