@@ -281,7 +281,7 @@ Module modTest
             ' A Nothing reply is treated as a failure without showing any message.
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -304,7 +304,7 @@ Module modTest
             respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_GENERAL, modTest.GENERAL_TEST_OFF, Nothing)
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -329,7 +329,7 @@ Module modTest
             respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_GENERAL, modTest.GENERAL_ECHO, Nothing)
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -361,7 +361,7 @@ Module modTest
 
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -387,7 +387,7 @@ Module modTest
             respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_GPS, modTest.GPS_ALIMENTACION_ON, Nothing)
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -410,7 +410,7 @@ Module modTest
             respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_GPS, modTest.GPS_ALIMENTACION_OFF, Nothing)
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -441,7 +441,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -470,7 +470,7 @@ Module modTest
             respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_LEDS, modTest.LEDS_PWMx, New Byte() {valor})
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -502,7 +502,7 @@ Module modTest
 
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then Return True
             End If
 
@@ -527,7 +527,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then Return True
             End If
 
@@ -550,7 +550,7 @@ Module modTest
             respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_BLUETOOTH, modTest.BLUE_TEST, Nothing)
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then Return True
             End If
 
@@ -570,7 +570,7 @@ Module modTest
             respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_BLUETOOTH, modTest.BLUE_MODO_SLEEP, Nothing)
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then Return True
             End If
 
@@ -594,7 +594,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then Return True
             End If
 
@@ -618,7 +618,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then Return True
             End If
 
@@ -641,7 +641,7 @@ Module modTest
             respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_DISPLAY, modTest.DISPLAY_TEST_OLED, Nothing)
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then Return True
             End If
 
@@ -694,7 +694,7 @@ Module modTest
             Respuesta = modComunicaciones.EnviarTrama_EsperarRespuesta(trama, 3500)
             If Respuesta Is Nothing Then Return False
 
-            If Respuesta.Length > 10 Then
+            If Respuesta.Length > modTest.POS_RESULTADO Then
                 If Respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then Return True
             End If
 
@@ -721,7 +721,7 @@ Module modTest
         respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_BATERIA, modTest.BATERIA_AJUSTE_TENSION, bvalor)
         If respuesta Is Nothing Then
             Return False
-        ElseIf respuesta.Length > 10 Then
+        ElseIf respuesta.Length > modTest.POS_RESULTADO Then
             If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                 Return True
             End If
@@ -743,7 +743,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -767,7 +767,7 @@ Module modTest
         respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_MEMORIA, modTest.MEMORIA_TEST, Nothing)
         If respuesta Is Nothing Then
             Return False
-        ElseIf respuesta.Length > 10 Then
+        ElseIf respuesta.Length > modTest.POS_RESULTADO Then
             If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                 Return True
             End If
@@ -791,7 +791,7 @@ Module modTest
         respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_LEDS, modTest.LEDS_AJUSTE_CORRIENTE, bvalor)
         If respuesta Is Nothing Then
             Return False
-        ElseIf respuesta.Length > 10 Then
+        ElseIf respuesta.Length > modTest.POS_RESULTADO Then
             If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                 Return True
             End If
@@ -812,7 +812,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -841,7 +841,7 @@ Module modTest
         respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_MPPT, modTest.MPPT_AJUSTE_CORRIENTE, bvalor)
         If respuesta Is Nothing Then
             Return False
-        ElseIf respuesta.Length > 10 Then
+        ElseIf respuesta.Length > modTest.POS_RESULTADO Then
             If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                 Return True
             End If
@@ -862,7 +862,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -891,7 +891,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -918,7 +918,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -945,7 +945,7 @@ Module modTest
 
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -997,7 +997,7 @@ Module modTest
 
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -1035,7 +1035,7 @@ Module modTest
 
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -1078,7 +1078,7 @@ Module modTest
 
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -1108,7 +1108,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -1138,7 +1138,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
@@ -1168,7 +1168,7 @@ Module modTest
             End If
             If respuesta Is Nothing Then Return False
 
-            If respuesta.Length > 10 Then
+            If respuesta.Length > modTest.POS_RESULTADO Then
                 If respuesta(modTest.POS_RESULTADO) = modTest.RESPUESTA_OK Then
                     Return True
                 End If
