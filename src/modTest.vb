@@ -659,10 +659,8 @@ Module modTest
     ''' Enviar_Telemando. The reply is judged the same way as everywhere else in this module.
     ''' </summary>
     Public Function Test_RotarPantalla(ByVal Rotacion As Byte) As Boolean
-        Dim lstTramas As New List(Of Byte())
 
         Dim Respuesta As Byte()
-        Dim ValorConsigna As Single
 
         ' trama(13) declares 14 bytes, indexes 0 to 13. Positions 12 and 13 are not assigned
         ' before the CRC call.
