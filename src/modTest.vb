@@ -1053,26 +1053,26 @@ Module modTest
     Public Function Test_4G_LP_EnviarSMS(ByVal numero As String) As Boolean
 
         Dim respuesta As Byte()
-        Dim parPin() As Byte
+        Dim parNumero() As Byte
         Dim cont As Byte
 
         Try
-            ' ReDim takes an upper bound, so parPin gets numero.Length + 1 bytes: one length byte
+            ' ReDim takes an upper bound, so parNumero gets numero.Length + 1 bytes: one length byte
             ' followed by one byte per character. An empty number gives the single byte {0}, and
             ' the loop does not run.
-            ReDim parPin(numero.Length)
+            ReDim parNumero(numero.Length)
 
             ' A number longer than 255 characters overflows CByte here. A Nothing number fails one
             ' line earlier. Both exceptions are caught below and the method returns False.
-            parPin(0) = CByte(numero.Length)
+            parNumero(0) = CByte(numero.Length)
             For cont = 1 To CByte(numero.Length)
                 ' Each character is converted on its own with Val, so a digit becomes its value
                 ' and any other character becomes 0. Example: "+34600" is sent as {6, 0, 3, 4, 6,
                 ' 0, 0}.
-                parPin(cont) = CByte(Val(numero(cont - 1)))
+                parNumero(cont) = CByte(Val(numero(cont - 1)))
             Next
 
-            respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_4G_LP, modTest._4G_LP_ENVIAR_SMS, parPin)
+            respuesta = modComunicaciones.Enviar_Telemando(modTest.TEST_4G_LP, modTest._4G_LP_ENVIAR_SMS, parNumero)
 
             If respuesta Is Nothing Then Return False
 
